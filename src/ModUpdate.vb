@@ -334,8 +334,7 @@ Module ModUpdate
     Friend Sub CreateShortcut(TargetDicrectory As String, TargetFileName As String, shortCutFileName As String)
         Dim desktopLocation = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
 
-        Dim t = Type.GetTypeFromProgID("WScript.Shell")
-        Dim obj = Activator.CreateInstance(t)
+        Dim obj = CreateObject("WScript.Shell")
         Dim shortcut = obj.CreateShortcut(desktopLocation & "\" & shortCutFileName)
         shortcut.Description = ""
         shortcut.Hotkey = ""
