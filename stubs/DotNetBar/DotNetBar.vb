@@ -126,8 +126,10 @@ Namespace DevComponents.DotNetBar.Controls
         End Property
     End Class
 
+    ''' <summary>A text box with its custom buttons beside it, inside (Mono passes no clicks to a text box's own children).</summary>
     Public Class TextBoxX
-        Inherits TextBox
+        Inherits Panel
+        Private ReadOnly box As New TextBox With {.Dock = DockStyle.Fill}
         Public ReadOnly Property Border As New ElementStyle
         Public ReadOnly Property ButtonCustom As New InputButtonSettings
         Public ReadOnly Property ButtonCustom2 As New InputButtonSettings
@@ -136,11 +138,21 @@ Namespace DevComponents.DotNetBar.Controls
         Public Event ButtonCustom2Click As EventHandler
 
         Public Sub New()
-            Controls.Add(ButtonCustom2.Button)
+            Controls.Add(box)
             Controls.Add(ButtonCustom.Button)
+            Controls.Add(ButtonCustom2.Button)
             AddHandler ButtonCustom.Button.Click, Sub() RaiseEvent ButtonCustomClick(Me, EventArgs.Empty)
             AddHandler ButtonCustom2.Button.Click, Sub() RaiseEvent ButtonCustom2Click(Me, EventArgs.Empty)
         End Sub
+
+        Public Overrides Property Text As String
+            Get
+                Return box.Text
+            End Get
+            Set(value As String)
+                box.Text = value
+            End Set
+        End Property
     End Class
 
 End Namespace
