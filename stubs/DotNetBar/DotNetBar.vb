@@ -59,12 +59,15 @@ Namespace DevComponents.DotNetBar
         Public Property SymbolColor As Color
         Public Property SymbolSize As Single
 
+        ' Near, Center and Far, as the label aligns its text.
+        Private Shared ReadOnly Alignments As ContentAlignment() = {ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight}
+
         Public Property TextAlignment As StringAlignment
             Get
-                Return CType(Array.IndexOf({ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight}, TextAlign), StringAlignment)
+                Return CType(Array.IndexOf(Alignments, TextAlign), StringAlignment)
             End Get
             Set(value As StringAlignment)
-                TextAlign = {ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight}(value)
+                TextAlign = Alignments(value)
             End Set
         End Property
     End Class
