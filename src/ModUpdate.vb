@@ -56,7 +56,7 @@ Module ModUpdate
     ''' http 파일 다운로드 클릭소프트 폴더 전용 함수
     ''' </summary>
     Sub IxneNex_HTTPDownLoad(httpFilePath As String, DownFilePath As String)
-        Dim x As String = "http://downloads.example/EMR/uClick/InstallProgram" + httpFilePath
+        Dim x As String = "https://downloads.example/EMR/uClick/InstallProgram" + httpFilePath
         My.Computer.Network.DownloadFile(
           x, DownFilePath, "", "", True, 100000, True)
     End Sub

@@ -1,4 +1,7 @@
+Imports System.Net.Security
+Imports System.Net.Sockets
 Imports System.Reflection
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 Imports Microsoft.Win32
 Imports ucpInstall
@@ -272,14 +275,16 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
-    ''' Runs run/ucpInstall.exe as a user would, from the work folder, with the download host at the
-    ''' given port of this machine. Started tells whether it started ucpInstall.exe from its install folder.
+    ''' Runs run/ucpInstall.exe as a user would, from the work folder, with the download host behind the
+    ''' proxy at the given port of this machine. Started tells whether it started ucpInstall.exe from its
+    ''' install folder.
     ''' </summary>
     Private Shared Function Bootstrap(work As String, port As Integer) As (ExitCode As Integer, Output As String, Started As Boolean)
         Dim started = False
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(work, "run", "ucpInstall.exe") & """") With {
             .WorkingDirectory = work, .UseShellExecute = False, .RedirectStandardError = True}
         info.EnvironmentVariables("http_proxy") = "http://127.0.0.1:" & port
+        info.EnvironmentVariables("XDG_CONFIG_HOME") = Path.Combine(work, "config")
         Dim launched = Encoding.UTF8.GetBytes(Path.Combine(work, "uClick클라이언트설치", "ucpInstall.exe"))
         Using bootstrapper = Process.Start(info)
             ' The started installer shares the error stream, so it ends when both have exited.
@@ -301,6 +306,50 @@ Public Class JobTests
         End Using
     End Function
 
+    ''' <summary>
+    ''' Serves the files under site as the download host over https, with a certificate for the host
+    ''' that only work/config trusts, behind a proxy that tunnels each CONNECT to it.
+    ''' </summary>
+    Private Shared Function ServeDownloadHost(work As String, site As String) As TcpListener
+        Dim info As New ProcessStartInfo("bash", "-c ""(openssl req -x509 -newkey rsa:2048 -nodes -keyout host.key -out host.crt -days 1 -subj /CN=downloads.example -addext subjectAltName=DNS:downloads.example" &
+                                         " && openssl pkcs12 -export -legacy -in host.crt -inkey host.key -out host.pfx -passout pass: && cert-sync --user host.crt) >/dev/null 2>&1""") With {
+            .WorkingDirectory = work, .UseShellExecute = False}
+        info.EnvironmentVariables("XDG_CONFIG_HOME") = Path.Combine(work, "config")
+        Process.Start(info).WaitForExit()
+        Dim certificate As New X509Certificate2(Path.Combine(work, "host.pfx"), "")
+
+        Dim readHead = Function(stream As Stream)
+                           Dim head As New StringBuilder
+                           Do Until head.ToString().EndsWith(vbCrLf & vbCrLf) OrElse head.Length > 4096
+                               head.Append(ChrW(stream.ReadByte()))
+                           Loop
+                           Return head.ToString()
+                       End Function
+        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim serve As New Threading.Thread(Sub()
+                                              Try
+                                                  Do
+                                                      Using client = listener.AcceptTcpClient(), tunnel = client.GetStream()
+                                                          If Not readHead(tunnel).StartsWith("CONNECT downloads.example:443 ") Then Continue Do
+                                                          Dim established = Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
+                                                          tunnel.Write(established, 0, established.Length)
+                                                          Using tls As New SslStream(tunnel)
+                                                              tls.AuthenticateAsServer(certificate)
+                                                              Dim body = File.ReadAllBytes(Path.Combine(site, readHead(tls).Split(" "c)(1).TrimStart("/"c)))
+                                                              Dim head = Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                                                              tls.Write(head, 0, head.Length)
+                                                              tls.Write(body, 0, body.Length)
+                                                          End Using
+                                                      End Using
+                                                  Loop
+                                              Catch
+                                              End Try
+                                          End Sub) With {.IsBackground = True}
+        serve.Start()
+        Return listener
+    End Function
+
     <Fact>
     Public Sub Job8_BootstrapDownloadsItsFilesAndStartsTheInstallerFromThere()
         Dim work = NewFolder()
@@ -317,7 +366,7 @@ Public Class JobTests
         Assert.False(unserved.Started)
 
         Dim site = Path.Combine(work, "site")
-        Dim served = Directory.CreateDirectory(Path.Combine(site, "http:", "downloads.example", "EMR", "uClick", "InstallProgram")).FullName
+        Dim served = Directory.CreateDirectory(Path.Combine(site, "EMR", "uClick", "InstallProgram")).FullName
         Dim files = {"ucpInstall.exe", "DevComponents.DotNetBar2.dll", "MySql.Data.dll", "mysql-connector-net-6.9.11.msi", "MySqlOdbc3.51.12Setup.exe"}
         For Each name In files.Take(3)
             File.Copy(Path.Combine(ProgramFolder, name), Path.Combine(served, name))
@@ -325,18 +374,15 @@ Public Class JobTests
         For Each name In files.Skip(3)
             File.WriteAllText(Path.Combine(served, name), name)
         Next
-        Dim serverInfo As New ProcessStartInfo("python3", "-u -m http.server --bind 127.0.0.1 0") With {
-            .WorkingDirectory = site, .UseShellExecute = False, .RedirectStandardOutput = True}
-        Using server = Process.Start(serverInfo)
-            Try
-                Dim port = CInt(RegularExpressions.Regex.Match(server.StandardOutput.ReadLine(), "port (\d+)").Groups(1).Value)
-                Dim downloaded = Bootstrap(work, port)
-                Assert.Equal(0, downloaded.ExitCode)
-                Assert.True(downloaded.Started)
-            Finally
-                server.Kill()
-            End Try
-        End Using
+        ' The host is asked for over https only.
+        Dim proxy = ServeDownloadHost(work, site)
+        Try
+            Dim downloaded = Bootstrap(work, CType(proxy.LocalEndpoint, Net.IPEndPoint).Port)
+            Assert.Equal(0, downloaded.ExitCode)
+            Assert.True(downloaded.Started)
+        Finally
+            proxy.Stop()
+        End Try
         For Each name In files
             Assert.Equal(File.ReadAllBytes(Path.Combine(served, name)), File.ReadAllBytes(Path.Combine(installFolder, name)))
         Next
