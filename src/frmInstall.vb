@@ -72,6 +72,7 @@ Public Class frmInstall
         If ProcessClose("ucpMain") = False Then pNames.Add("※ uClick 메인(ucpMain)이 종료되지 않았습니다.")
 
         If pNames.Count > 0 Then
+            MsgBox(String.Join(vbCrLf, pNames))
             Return False
         End If
 
@@ -85,7 +86,7 @@ Public Class frmInstall
 
     Private Sub Start_Install(Optional showMessage As Boolean = True)
         '설치 시작 및 요건체크
-        ProgramKill()
+        If ProgramKill() = False Then Exit Sub
 
         Dim dt As DataTable
         '인스톨 폴더 생성
@@ -155,8 +156,8 @@ Public Class frmInstall
                 uclf2.uLastWriteTime = dr("uf_lastwritetime")
                 uclf2.uFile = dr("uf_file")
                 uclf2.ufByte = dr("uf_byte")
-' A failed download is retried once only; a second failure skips the file silently, but it still
-' counts toward the progress bar and counter.
+' A failed download is retried once only; a second failure shows the error and stops the install,
+' leaving the files set aside so far in DeletedFiles.
 Retry:
                 Try
                     If System.IO.File.Exists(spFile) Then
@@ -170,7 +171,8 @@ Retry:
                     If bRetry = False Then
                         bRetry = True : GoTo Retry
                     End If
-                    Exit Try
+                    MsgBox("설치에 실패하였습니다." & vbCrLf & spFile & vbCrLf & ex.Message)
+                    Exit Sub
                 End Try
             End If
 

@@ -153,21 +153,38 @@ Public Class JobTests
                    ("", "old.dll", "V00009999", "old", #2024-01-02 03:04:05#))
         File.WriteAllText(IniBesideExe, "[Client]" & vbCrLf & "05=csudata" & vbCrLf)
         Dim folder = NewFolder()
-        ' A running ucpMain that does not close holds the install up for a while, but not off.
-        Dim ucpMain = Path.Combine(NewFolder(), "ucpMain")
-        File.Copy("/bin/sleep", ucpMain)
-        Using running = Process.Start(ucpMain, "60")
-            Try
-                Assert.Equal({Completed}, Install(folder, True, Nothing))
-            Finally
-                running.Kill()
-            End Try
-        End Using
 
+        Assert.Equal({Completed}, Install(folder, True, Nothing))
         Assert.True(File.Exists(Path.Combine(folder, "new.dll")))
         Assert.False(File.Exists(Path.Combine(folder, "old.dll")))
         Assert.False(File.Exists(Path.Combine(folder, "uSuClient.ini")))
         Assert.DoesNotContain(Shortcuts, Function(name) File.Exists(Path.Combine(Desktop, name)))
+    End Sub
+
+    <Fact>
+    Public Sub Install_StopsWithItsMessageWhenUcpMainStaysOpenOrAFileFailsTwice()
+        StoreFiles(("", "ucpMain.exe", "V00010001", "new", #2024-01-02 03:04:05#))
+        Dim folder = NewFolder()
+        ' A running ucpMain that does not close holds the install off.
+        Dim ucpMain = Path.Combine(NewFolder(), "ucpMain")
+        File.Copy("/bin/sleep", ucpMain)
+        Using running = Process.Start(ucpMain, "60")
+            Try
+                Assert.Equal({"※ uClick 메인(ucpMain)이 종료되지 않았습니다."}, Install(folder, True, Nothing))
+            Finally
+                running.Kill()
+            End Try
+        End Using
+        Assert.Empty(Directory.GetFileSystemEntries(folder))
+
+        ' A blob that is no gzip fails twice: the install stops there, and the old file stays set aside.
+        File.WriteAllText(Path.Combine(folder, "ucpMain.exe"), "old")
+        Using con = ConnectDb(), corrupt As New MySql.Data.MySqlClient.MySqlCommand("UPDATE uclickfiles SET uf_file = @file", con)
+            corrupt.Parameters.AddWithValue("@file", New Byte() {1, 2, 3, 4, 0, 0, 0, 0})
+            corrupt.ExecuteNonQuery()
+        End Using
+        Assert.StartsWith("설치에 실패하였습니다." & vbCrLf & folder & "\ucpMain.exe", Assert.Single(Install(folder, True, Nothing)))
+        Assert.Equal("old", File.ReadAllText(Assert.Single(Directory.GetFiles(Path.Combine(folder, "DeletedFiles")))))
     End Sub
 
     <Fact>
