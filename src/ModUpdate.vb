@@ -104,7 +104,7 @@ Module ModUpdate
         RtTable = New DataTable
         cmd.Connection = tCon
 
-        If UCase(tCon.Database) <> UCase(DBNm) Then tCon.ChangeDatabase(DBNm)
+        If DBNm <> "" AndAlso UCase(tCon.Database) <> UCase(DBNm) Then tCon.ChangeDatabase(DBNm)
         cmd.CommandText = SQuery
         da.SelectCommand = cmd
         da.Fill(RtTable)
@@ -121,7 +121,7 @@ Module ModUpdate
 
         Excute.Connection = tCon
 
-        If UCase(tCon.Database) <> UCase(DBNm) Then tCon.ChangeDatabase(DBNm)
+        If DBNm <> "" AndAlso UCase(tCon.Database) <> UCase(DBNm) Then tCon.ChangeDatabase(DBNm)
         Excute.CommandText = SQuery
         Excute.ExecuteNonQuery()
     End Sub
@@ -134,8 +134,8 @@ Module ModUpdate
         Con = Nothing
     End Sub
 
-    Public Sub byteToBlobField(tCon As MySql.Data.MySqlClient.MySqlConnection,
-                               Sql As String, Buffer As Byte(), Optional DBName As String = "cpm")
+    Public Function byteToBlobField(tCon As MySql.Data.MySqlClient.MySqlConnection,
+                               Sql As String, Buffer As Byte(), Optional DBName As String = "cpm") As Boolean
         Dim Excute As New MySqlCommand
         Dim P_File As New MySqlParameter
 
@@ -150,10 +150,12 @@ Module ModUpdate
             Excute.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         End Try
-    End Sub
+        Return True
+    End Function
 
-    Friend Function FindWindowClose(Optional ByVal lpClassName As String = "", Optional ByVal lpWindowName As String = "") As Boolean
+    Friend Function FindWindowClose(Optional ByVal lpClassName As String = Nothing, Optional ByVal lpWindowName As String = Nothing) As Boolean
         Dim WinHwnd As IntPtr
         Dim Sw As New Stopwatch
         Dim Result As Boolean = True
@@ -290,6 +292,7 @@ Module ModUpdate
                 offset += bytesRead
                 total += bytesRead
             End While
+            ReDim Preserve buffer(total - 1)
             Return buffer
         Catch e As ApplicationException
             MessageBox.Show(e.Message, "An Error occured during compression",
@@ -307,7 +310,7 @@ Module ModUpdate
 #End Region
 
     Public Function commandExecute(FileName As String, Optional Arguments As String = "",
-                                   Optional CreateNoWindow As Boolean = False, Optional UseShellExecute As Boolean = False) As Boolean
+                                   Optional CreateNoWindow As Boolean = False, Optional UseShellExecute As Boolean = True) As Boolean
         Dim StartInfo As New ProcessStartInfo
         Dim CmdProcess As New Process
 
@@ -361,6 +364,7 @@ Module ModUpdate
                     Continue For
                 End If
                 Dim regDisplayVersion = regApplication.GetValue("DisplayVersion", "")
+                regApplication.Close()
                 If regDisplayVersion Is Nothing Then
                     Continue For
                 End If
@@ -370,6 +374,7 @@ Module ModUpdate
                     Exit For
                 End If
             Next
+            regUninstall.Close()
         Else
             Return True
         End If

@@ -78,6 +78,7 @@ Public Class SuClientDownLoadViewModel
             sw.Close()
             sw.Dispose()
         Catch ex As Exception
+            If sw IsNot Nothing Then sw.Dispose()
             MsgBox("파일 저장에 실패했습니다.!!")
             Return False
         End Try
