@@ -36,7 +36,11 @@ Public Class JobTests
                                                       whileOpen(form)
                                                       form.Close()
                                                   End Sub
-                           watch.Start()
+                           ' Main runs the window that My.Forms makes for this thread. The watch starts once that
+                           ' window's own Load handler has returned: the message boxes that Load shows pump this
+                           ' thread's messages, and between two of them the window looks up and idle.
+                           Dim forms = ProgramModule("My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+                           AddHandler CType(forms.GetType().GetProperty("frmInstall").GetValue(forms), frmInstall).Load, Sub() watch.Start()
                            CallModule("ModInstall", "Main")
                            messages = dialogs.Messages
                        End Using

@@ -19,4 +19,6 @@ done
 
 dotnet build tests/ucpInstall.Tests.vbproj -nologo -v q
 cd tests/bin/Debug/net48
-MONO_IOMAP=all xvfb-run -a mono xunit.console.exe ucpInstall.Tests.dll -noshadow
+# -noreset: Mono opens the display, closes it and opens it again at once, and a server that resets when
+# its last client leaves drops that second connection ("Could not open display").
+MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" mono xunit.console.exe ucpInstall.Tests.dll -noshadow
