@@ -48,8 +48,8 @@ Module ModInstall
 
                                     ' allFileLst에 있는파일 다운로드
                                     For Each filenm In allFileLst
-                                        Dim installfolder = IO.Path.Combine(TargetDirectory.FullName, filenm)
-                                        IxneNex_HTTPDownLoad(String.Concat("\", filenm), installfolder)
+                                        Dim downFilePath = IO.Path.Combine(TargetDirectory.FullName, filenm)
+                                        IxneNex_HTTPDownLoad(String.Concat("\", filenm), downFilePath)
                                     Next
                                 End Sub
 

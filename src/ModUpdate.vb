@@ -56,9 +56,9 @@ Module ModUpdate
     ''' http 파일 다운로드 클릭소프트 폴더 전용 함수
     ''' </summary>
     Sub IxneNex_HTTPDownLoad(httpFilePath As String, DownFilePath As String)
-        Dim x As String = "https://downloads.example/EMR/uClick/InstallProgram" + httpFilePath
+        Dim url As String = "https://downloads.example/EMR/uClick/InstallProgram" + httpFilePath
         My.Computer.Network.DownloadFile(
-          x, DownFilePath, "", "", True, 100000, True)
+          url, DownFilePath, "", "", True, 100000, True)
     End Sub
 
 

@@ -43,17 +43,17 @@ Public Class SuClientDownLoadViewModel
     Public Function GetLastVersion() As String
         Dim LastVersion As String = ""
         Dim Query As String
-        Dim myReader As DataTable
+        Dim dt As DataTable
         Query = " SELECT MAX(uf_version) FROM uclickfiles "
-        myReader = ModUpdate.My_SELECT(svCon, Query, "cpm")
+        dt = ModUpdate.My_SELECT(svCon, Query, "cpm")
         ' Appending "" turns the DBNull that MAX returns on an empty table into an empty string,
         ' which the fallback below then catches.
-        If myReader.Rows.Count > 0 Then LastVersion = Trim(myReader.Rows(0).Item(0) & "")
+        If dt.Rows.Count > 0 Then LastVersion = Trim(dt.Rows(0).Item(0) & "")
         If Trim(LastVersion) = "" Then
             LastVersion = "V00020001" 'Default 버전
         End If
-        myReader.Dispose()
-        myReader = Nothing
+        dt.Dispose()
+        dt = Nothing
         Return LastVersion
     End Function
     Public Function DownLoadSuClient(iniFilePath As String, Optional clientVersion As String = Nothing, Optional isNewInstall As Boolean = False) As Boolean
@@ -92,8 +92,8 @@ Public Class SuClientDownLoadViewModel
         ' 검색 시작 헤더 설정
         Dim startHeader = Function(headerText As String) lines.IndexOf(headerText)
 
-        ' 다음 크기 헤더 설정
-        Dim nextSizeHeader = Function(headerIndex As Integer)
+        ' 다음 섹션 헤더 설정
+        Dim nextHeaderLine = Function(headerIndex As Integer)
                                  ' 다음 라인의 첫 글자가 "["이면 해당 헤더 시작
                                  For i As Integer = headerIndex + 1 To lines.Count - 1
                                      ' The section ends at the next line starting with "[", or -1
@@ -111,8 +111,8 @@ Public Class SuClientDownLoadViewModel
             Return
         End If
 
-        ' nextSizeHeader 람다식 실행
-        Dim nextIndex As Integer = nextSizeHeader.Invoke(startIndex)
+        ' nextHeaderLine 람다식 실행
+        Dim nextIndex As Integer = nextHeaderLine.Invoke(startIndex)
         Dim removeLength As Integer = lines.Count - nextIndex
 
         If removeLength > 0 Then
