@@ -59,8 +59,7 @@ Module ModInstall
 
             '설치하는곳이 존재하는지 체크후 없으면 생성
             If TargetDirectory.Exists Then
-                Dim isAllFile = IsAllFileExists(TargetDirectory.FullName)
-                If isAllFile Then
+                If IsAllFileExists(TargetDirectory.FullName) Then
                     LaunchApp()
                 Else
                     DownloadFiles()

@@ -137,7 +137,6 @@ Module ModUpdate
     Public Function byteToBlobField(tCon As MySql.Data.MySqlClient.MySqlConnection,
                                Sql As String, Buffer As Byte(), Optional DBName As String = "cpm") As Boolean
         Dim Excute As New MySqlCommand
-        Dim P_File As New MySqlParameter
 
         Excute.Parameters.Add("?", MySqlDbType.Binary).Value = Buffer
 
@@ -206,14 +205,10 @@ Module ModUpdate
     ''' 파일을 ByteArray로 변환한 후 압축, 압축하지않으면 DataCenter Socket 전송시 오류
     ''' </summary>
     Public Function CompressByte(ByVal Buf As Byte()) As Byte()
-        Dim buffer As Byte() = Buf
-        Dim ContentStream As FileStream = Nothing
-        Dim DestinationStream As FileStream = Nothing
-        Dim compressedStream As GZipStream = Nothing
         Try
             Using memStream = New MemoryStream()
                 Using zpStream = New GZipStream(memStream, CompressionMode.Compress, True)
-                    zpStream.Write(buffer, 0, buffer.Length)
+                    zpStream.Write(Buf, 0, Buf.Length)
                 End Using
                 Return memStream.ToArray()
             End Using
@@ -222,7 +217,7 @@ Module ModUpdate
             MessageBox.Show(e.Message, "An Error occured during compression",
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
-        Return buffer
+        Return Buf
     End Function
 
     Public Sub DecompressFile_FromByte(ByVal Buf As Byte(), ByVal destinationFile As String)
@@ -234,7 +229,7 @@ Module ModUpdate
             compressedStream = New GZipStream(ms, CompressionMode.Decompress, True)
             lenBytes = New Byte(4) {}
             Dim nPos As Integer = ms.ToArray().Length - 4
-            ms.Position = CType(nPos, Long)
+            ms.Position = nPos
             ms.Read(lenBytes, 0, 4)
             ms.Position = 0
             Dim nLen As Integer = BitConverter.ToInt32(lenBytes, 0)
@@ -277,7 +272,7 @@ Module ModUpdate
             compressedStream = New GZipStream(ms, CompressionMode.Decompress, True)
             lenBytes = New Byte(4) {}
             Dim nPos As Integer = ms.ToArray().Length - 4
-            ms.Position = CType(nPos, Long)
+            ms.Position = nPos
             ms.Read(lenBytes, 0, 4)
             ms.Position = 0
             Dim nLen As Integer = BitConverter.ToInt32(lenBytes, 0)

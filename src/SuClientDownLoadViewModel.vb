@@ -58,7 +58,6 @@ Public Class SuClientDownLoadViewModel
     End Function
     Public Function DownLoadSuClient(iniFilePath As String, Optional clientVersion As String = Nothing, Optional isNewInstall As Boolean = False) As Boolean
         If clientVersion = Nothing Then clientVersion = GetLastVersion()
-        Dim downLoadType As uSuClientDownLoad = uSuClientDownLoad.Default
         Dim sw As IO.StreamWriter
         Dim oText As String = GetDefaultSuClientText()
         Dim msgText As String

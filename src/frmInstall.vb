@@ -190,7 +190,6 @@ Retry:
 
         '환경설정 파일 생성 (uSuClient.ini)
         Dim lastVer As String = Vm.GetLastVersion()
-        Dim suFile As String = destPath & "\uSuClient.ini"
 
         ' On reinstall, the shortcuts and uSuClient.ini are left as they are. The connector is
         ' installed in both cases.
