@@ -29,18 +29,18 @@ Public Class JobTests
         Dim messages As List(Of String) = Nothing
         OnUiThread(Sub()
                        Using dialogs As New Dialogs(), watch As New Timer With {.Interval = 100}
-                           AddHandler watch.Tick, Sub()
-                                                      Dim form = Application.OpenForms.OfType(Of frmInstall)().FirstOrDefault(Function(f) f.Visible)
-                                                      If form Is Nothing OrElse Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Modal) Then Exit Sub
-                                                      watch.Stop()
-                                                      whileOpen(form)
-                                                      form.Close()
-                                                  End Sub
                            ' Main runs the window that My.Forms makes for this thread. The watch starts once that
                            ' window's own Load handler has returned: the message boxes that Load shows pump this
                            ' thread's messages, and between two of them the window looks up and idle.
                            Dim forms = ProgramModule("My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-                           AddHandler CType(forms.GetType().GetProperty("frmInstall").GetValue(forms), frmInstall).Load, Sub() watch.Start()
+                           Dim form = CType(forms.GetType().GetProperty("frmInstall").GetValue(forms), frmInstall)
+                           AddHandler form.Load, Sub() watch.Start()
+                           AddHandler watch.Tick, Sub()
+                                                      If Not form.Visible OrElse Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Modal) Then Exit Sub
+                                                      watch.Stop()
+                                                      whileOpen(form)
+                                                      form.Close()
+                                                  End Sub
                            CallModule("ModInstall", "Main")
                            messages = dialogs.Messages
                        End Using
